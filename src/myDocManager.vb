@@ -15,7 +15,7 @@ Friend Class myDocManager
             ' Assigned first so the handlers stay attached even if writing to the active
             ' document's editor fails.
             pAcadDocColl = Application.DocumentManager
-            Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage("" & Chr(13) & Chr(10) & "clsMain.myDocManager initialized")
+            Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(vbCrLf & "clsMain.myDocManager initialized")
         Catch ex As System.Exception
             MsgBox("Fehler beim Zugriff auf AutoCAD")
         End Try
