@@ -1,6 +1,5 @@
 Imports System
 Imports System.Runtime.InteropServices
-Imports EventArgs = System.EventArgs
 Imports Autodesk.AutoCAD.Runtime
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
